@@ -1,0 +1,10 @@
+#!/usr/bin/env bash
+# Builds EasyTunnel if needed, starts the stand-in SSH server, and starts the program
+# from its output folder (where plink.exe, the stand-in from stubs/, lies beside it).
+set -euo pipefail
+cd "$(dirname "$0")"
+dotnet build src -c Release -nologo -v q
+bash stubs/ssh-server.sh
+export PATH="$PWD/stubs:$PATH"
+cd src/bin/Release/net48
+exec mono EasyTunnel.exe
