@@ -313,7 +313,7 @@ Public Class frmMain
             Dim blnMark As Boolean = False
             If lvList.Items(n).SubItems(3).Text = "Yes" Then
                 Try
-                    If Process.GetProcessById(lvList.Items(n).SubItems(3).Tag, My.Computer.Name).Responding Then
+                    If Not Process.GetProcessById(lvList.Items(n).SubItems(3).Tag, My.Computer.Name).HasExited Then
                         blnMark = True
                     End If
                 Catch
@@ -546,6 +546,7 @@ Public Class frmMain
             End Try
         End If
         CheckForAllTunnels()
+        UpdateButtonStatus()
     End Sub
 
     Private Function QuoteArg(ByVal value As Object) As String
@@ -635,6 +636,7 @@ Public Class frmMain
             End Try
         End If
         CheckForAllTunnels()
+        UpdateButtonStatus()
     End Sub
 
     Private Sub PopupAllConnected()

@@ -9,25 +9,6 @@ Public Class ListTests
         Reset()
     End Sub
 
-    ' Fills the fields as a user types them; ip empty means a SOCKS tunnel on port
-    Private Sub Fill(ByVal name As String, ByVal host As String, ByVal user As String, ByVal pass As String, ByVal ip As String, ByVal ParamArray ports() As String)
-        f.txtConnectionName.Text = name
-        f.txtHost.Text = host
-        f.txtUser.Text = user
-        f.txtPass.Focus()
-        f.txtPass.Text = pass
-        f.txtPort.Focus()
-        f.cbRedirection.Checked = ip <> ""
-        If ip = "" Then
-            f.txtSOCKSPort.Text = ports(0)
-        Else
-            f.txtFromPort.Text = ports(0)
-            f.txtLocalIP.Text = ip
-            f.txtToPort.Text = ports(1)
-        End If
-        Pump(50)
-    End Sub
-
     Private Function Row(ByVal i As Integer) As String
         Return String.Join("|", f.lvList.Items(i).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text))
     End Function

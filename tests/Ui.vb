@@ -56,6 +56,26 @@ Module Ui
         strConnectPassword = ""
     End Sub
 
+    ' Fills the fields as a user types them; ip empty means a SOCKS tunnel on port
+    Public Sub Fill(ByVal name As String, ByVal host As String, ByVal user As String, ByVal pass As String, ByVal ip As String, ByVal ParamArray ports() As String)
+        Dim f As frmMain = Global.EasyTunnel.My.MyProject.Forms.frmMain
+        f.txtConnectionName.Text = name
+        f.txtHost.Text = host
+        f.txtUser.Text = user
+        f.txtPass.Focus()
+        f.txtPass.Text = pass
+        f.txtPort.Focus()
+        f.cbRedirection.Checked = ip <> ""
+        If ip = "" Then
+            f.txtSOCKSPort.Text = ports(0)
+        Else
+            f.txtFromPort.Text = ports(0)
+            f.txtLocalIP.Text = ip
+            f.txtToPort.Text = ports(1)
+        End If
+        Pump(50)
+    End Sub
+
     ' Answers the message boxes that come next, in this order; their texts go to Messages
     Public Sub Answer(ParamArray results() As DialogResult)
         For Each r As DialogResult In results
