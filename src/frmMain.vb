@@ -225,7 +225,6 @@ Public Class frmMain
         If cbStartMinimized.Checked Then
             Me.WindowState = FormWindowState.Minimized
             Me.Visible = False
-            Me.ShowInTaskbar = False
             niNotify.Visible = True
         End If
         If cbConnectAllOnStartup.Checked Then ConnectAllTunnelsToolStripMenuItem.PerformClick()

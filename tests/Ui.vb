@@ -21,7 +21,7 @@ Module Ui
 
     ' Opens the main window anew in the current folder, as the program's start does
     Public Function Start() As frmMain
-        If Global.EasyTunnel.My.MyProject.Forms.frmMain.Visible Then Reset()
+        EndTunnels()
         Global.EasyTunnel.My.MyProject.Forms.frmMain = Nothing
         modVarFunc.answer = "" : passToLoad = "" : strConnectPassword = ""
         mblnPermissionToSave = False : blnSettingsChanged = False
@@ -39,8 +39,15 @@ Module Ui
         Return Global.EasyTunnel.My.MyProject.Forms.frmMain
     End Function
 
-    ' Ends every tunnel's plink and empties the list, so that the next test starts clean
+    ' Ends every tunnel's plink and empties the list and the answers, so that the next test starts clean
     Public Sub Reset()
+        EndTunnels()
+        steps.Clear()
+        Messages.Clear()
+        strConnectPassword = ""
+    End Sub
+
+    Private Sub EndTunnels()
         Dim f As frmMain = Global.EasyTunnel.My.MyProject.Forms.frmMain
         For Each item As ListViewItem In f.lvList.Items
             If item.SubItems(3).Text = "Yes" Then
@@ -51,9 +58,6 @@ Module Ui
             End If
         Next
         f.lvList.Items.Clear()
-        steps.Clear()
-        Messages.Clear()
-        strConnectPassword = ""
     End Sub
 
     ' Fills the fields as a user types them; ip empty means a SOCKS tunnel on port
@@ -108,6 +112,11 @@ Module Ui
         Next
     End Sub
 
+    ' Whether the main window is on the screen: under Mono, Form.Visible can lag behind
+    Public Function Shown() As Boolean
+        Return Xdo("search --onlyvisible --name ""EasyTunnel - QuanoRo""").Trim() <> ""
+    End Function
+
     ' Lets the forms and their timers run for ms milliseconds
     Public Sub Pump(ByVal ms As Integer)
         Dim until As Date = Date.Now.AddMilliseconds(ms)
@@ -161,11 +170,11 @@ Module Ui
             If id = "" Then Threading.Thread.Sleep(200)
         Loop
         If id = "" Then Return False
-        Threading.Thread.Sleep(300)
-        Xdo("windowfocus --sync " & id)
+        Threading.Thread.Sleep(1000)
+        Xdo("windowactivate --sync " & id)
         For Each k As String In keys
             Xdo("key --clearmodifiers " & k)
-            Threading.Thread.Sleep(200)
+            Threading.Thread.Sleep(500)
         Next
         Return True
     End Function
