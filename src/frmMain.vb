@@ -191,7 +191,7 @@ Public Class frmMain
     Private Sub frmMain_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         If Not My.Computer.FileSystem.FileExists("plink.exe") Then
             If MessageBox.Show("Please put a valid copy of plink.exe in this program's directory." & vbNewLine _
-            & "You can get this at : http://www.chiark.greenend.org.uk/~sgtatham/putty/download.html for free. Do you want to get there now ?", "Missing plink.exe", MessageBoxButtons.YesNo, MessageBoxIcon.Error) = Windows.Forms.DialogResult.Yes Then Process.Start("http://www.chiark.greenend.org.uk/~sgtatham/putty/download.html")
+            & "You can get this at : http://www.chiark.greenend.org.uk/~sgtatham/putty/download.html for free. Do you want to get there now ?", "Missing plink.exe", MessageBoxButtons.YesNo, MessageBoxIcon.Error) = Windows.Forms.DialogResult.Yes Then Process.Start("xdg-open", "http://www.chiark.greenend.org.uk/~sgtatham/putty/download.html")
             End
         End If
         If tsmiCheckUpdates.Checked Then CheckForUpdate()
@@ -264,12 +264,12 @@ Public Class frmMain
                     strIMajor = My.Application.Info.Version.Major
                     strIMinor = My.Application.Info.Version.Minor
                     If LatestVerMajor > strIMajor Then
-                        If MessageBox.Show("A new version of EasyTunnel is available (" & LatestVerMajor & "." & LatestVerMinor & "). Do you want to go to the download page ?", "New version available", MessageBoxButtons.YesNo, MessageBoxIcon.Information) = Windows.Forms.DialogResult.Yes Then Process.Start("http://www.quanoro.example/downloads/")
+                        If MessageBox.Show("A new version of EasyTunnel is available (" & LatestVerMajor & "." & LatestVerMinor & "). Do you want to go to the download page ?", "New version available", MessageBoxButtons.YesNo, MessageBoxIcon.Information) = Windows.Forms.DialogResult.Yes Then Process.Start("xdg-open", "http://www.quanoro.example/downloads/")
                     ElseIf LatestVerMinor > strIMinor And LatestVerMajor = strIMajor Then
-                        If MessageBox.Show("A new version of EasyTunnel is available (" & LatestVerMajor & "." & LatestVerMinor & "). Do you want to go to the download page ?", "New version available", MessageBoxButtons.YesNo, MessageBoxIcon.Information) = Windows.Forms.DialogResult.Yes Then Process.Start("http://www.quanoro.example/downloads/")
+                        If MessageBox.Show("A new version of EasyTunnel is available (" & LatestVerMajor & "." & LatestVerMinor & "). Do you want to go to the download page ?", "New version available", MessageBoxButtons.YesNo, MessageBoxIcon.Information) = Windows.Forms.DialogResult.Yes Then Process.Start("xdg-open", "http://www.quanoro.example/downloads/")
                     Else
                         If Show = True Then
-                            If MessageBox.Show("You are currently running the latest version of EasyTunnel (" & strIMajor & "." & strIMinor & ")." & vbNewLine & "Would you still like to visit the Website to check for news ?", "EasyTunnel", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then Process.Start("http://www.quanoro.example/")
+                            If MessageBox.Show("You are currently running the latest version of EasyTunnel (" & strIMajor & "." & strIMinor & ")." & vbNewLine & "Would you still like to visit the Website to check for news ?", "EasyTunnel", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then Process.Start("xdg-open", "http://www.quanoro.example/")
                         End If
                     End If
                 End If
@@ -1041,7 +1041,7 @@ Public Class frmMain
     End Sub
 
     Private Sub lnklblSite_LinkClicked(ByVal sender As System.Object, ByVal e As System.Windows.Forms.LinkLabelLinkClickedEventArgs) Handles lnklblSite.LinkClicked
-        Process.Start("http://www.quanoro.example")
+        Process.Start("xdg-open", "http://www.quanoro.example")
     End Sub
 
     Private Sub tsmiCheckUpdates_CheckStateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles tsmiCheckUpdates.CheckStateChanged
