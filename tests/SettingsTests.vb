@@ -20,6 +20,12 @@ Public Class SettingsTests
         f.btnAdd.PerformClick()
     End Sub
 
+    ' File > Save settings, answering Yes to saving without a master password
+    Private Sub Save()
+        Answer(DialogResult.Yes, DialogResult.OK)
+        f.SaveSettingsToEncryptedFileToolStripMenuItem.PerformClick()
+    End Sub
+
     Private Function Row(ByVal i As Integer) As String
         Return String.Join("|", f.lvList.Items(i).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text)) & "|" & f.lvList.Items(i).SubItems(2).Tag
     End Function
@@ -41,8 +47,7 @@ Public Class SettingsTests
         AddSocks("proxy", "127.0.0.1", "1080")
         f.cbReconnectOnLost.Checked = True
         f.cbPopupSuccess.Checked = False
-        Answer(DialogResult.Yes, DialogResult.OK)
-        f.SaveSettingsToEncryptedFileToolStripMenuItem.PerformClick()
+        Save()
         Assert.That(Messages(0), Does.StartWith("You have not set the master password"))
         Assert.That(File.Exists(Path.Combine(dir, "settings.enc")))
         f = Start()
@@ -109,8 +114,7 @@ Public Class SettingsTests
         AddSocks("proxy", "127.0.0.1", "1081")
         f.cbStartMinimized.Checked = True
         f.cbConnectAllOnStartup.Checked = True
-        Answer(DialogResult.Yes, DialogResult.OK)
-        f.SaveSettingsToEncryptedFileToolStripMenuItem.PerformClick()
+        Save()
         f = Start()
         Assert.That(f.niNotify.Visible And Not Shown())
         Assert.That(f.lvList.Items(0).SubItems(3).Text, [Is].EqualTo("Yes"))

@@ -12,13 +12,15 @@ Public Class StartTests
                     [Is].EqualTo({"File", "Options", "Help", "Auto-fill (examples)"}))
     End Sub
 
-    <Test>
-    Public Sub WithoutPlinkItSaysSoAndEnds()
+    ' Yes opens the download page through the stand-in browser (stubs/xdg-open), which prints its address
+    <TestCase("n", False), TestCase("Return", True)>
+    Public Sub WithoutPlinkItSaysSoOffersTheDownloadPageAndEnds(ByVal key As String, ByVal opens As Boolean)
         Dim dir As String = NewFolder()
         File.Delete(Path.Combine(dir, "plink.exe"))
         Dim p As Process = RunExe(dir)
-        Assert.That(Press("Missing plink.exe", "n"), "no message about the missing plink.exe")
+        Assert.That(Press("Missing plink.exe", key), "no message about the missing plink.exe")
         Assert.That(p.WaitForExit(20000), "the program did not end")
+        Assert.That(WaitFor(Function() ExeOutput.ToString().Contains("http://www.chiark.greenend.org.uk/~sgtatham/putty/download.html"), If(opens, 10, 2)), [Is].EqualTo(opens))
     End Sub
 
     <Test>

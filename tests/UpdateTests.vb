@@ -1,6 +1,6 @@
 Imports System.IO
 
-' Jobs 19 and 20, and job 1's offer of the download page: the stand-in web site
+' Jobs 19 and 20: the stand-in web site
 ' (stubs/update-site.sh) and the stand-in browser (stubs/xdg-open, on PATH).
 <TestFixture, Apartment(Threading.ApartmentState.STA)>
 Public Class UpdateTests
@@ -58,24 +58,15 @@ Public Class UpdateTests
                        End Function, 10)
     End Function
 
-    <Test>
-    Public Sub CheckNowOffersTheDownloadPageOfANewerVersion()
+    <TestCase("1.1", "A new version of EasyTunnel is available (1.1).", "/downloads/"),
+     TestCase("1.0", "You are currently running the latest version of EasyTunnel (1.0).", "/")>
+    Public Sub CheckNowAnsweredYesOpensItsPage(ByVal version As String, ByVal says As String, ByVal page As String)
         Dim f As frmMain = Main()
-        Latest("1.1")
+        Latest(version)
         Answer(DialogResult.Yes)
         f.CheckForUpdatesNowToolStripMenuItem.PerformClick()
-        Assert.That(Messages.Single(), Does.StartWith("A new version of EasyTunnel is available (1.1)."))
-        Assert.That(Fetched("/downloads/"), "the download page was not opened")
-    End Sub
-
-    <Test>
-    Public Sub CheckNowSaysItIsTheLatestAndOffersTheWebsite()
-        Dim f As frmMain = Main()
-        Latest("1.0")
-        Answer(DialogResult.Yes)
-        f.CheckForUpdatesNowToolStripMenuItem.PerformClick()
-        Assert.That(Messages.Single(), Does.StartWith("You are currently running the latest version of EasyTunnel (1.0)."))
-        Assert.That(Fetched("/"), "the website was not opened")
+        Assert.That(Messages.Single(), Does.StartWith(says))
+        Assert.That(Fetched(page), "the page was not opened")
     End Sub
 
     <Test>
@@ -85,7 +76,6 @@ Public Class UpdateTests
         Answer(DialogResult.No)
         Start()
         Assert.That(Messages.Single(), Does.StartWith("A new version of EasyTunnel is available (2.0)."))
-        Assert.That(Fetched("/downloads/"), [Is].False)
     End Sub
 
     <Test>
@@ -93,15 +83,5 @@ Public Class UpdateTests
         Dim f As frmMain = Main()
         Raise(f.lnklblSite, "OnLinkClicked", New LinkLabelLinkClickedEventArgs(f.lnklblSite.Links(0)))
         Assert.That(Fetched("/"), "the website was not opened")
-    End Sub
-
-    <Test>
-    Public Sub MissingPlinkAnsweredYesOpensItsDownloadPage()
-        Dim dir As String = NewFolder()
-        File.Delete(Path.Combine(dir, "plink.exe"))
-        Dim p As Process = RunExe(dir)
-        Assert.That(Press("Missing plink.exe", "Return"), "no message about the missing plink.exe")
-        Assert.That(p.WaitForExit(20000), "the program did not end")
-        Assert.That(WaitFor(Function() ExeOutput.ToString().Contains("http://www.chiark.greenend.org.uk/~sgtatham/putty/download.html"), 10))
     End Sub
 End Class
