@@ -103,6 +103,7 @@ Module Ui
         For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
             If f.Visible AndAlso f.GetType().Name = steps.Peek().Key Then
                 Dim act As Action(Of Form) = steps.Dequeue().Value
+                f.Owner = Nothing ' else Mono's finalizer of the dialog lays out a main window that may be gone, and crashes
                 If f.GetType().Name = "MessageBoxForm" Then
                     Messages.Add(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f))
                 End If
