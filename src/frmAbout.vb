@@ -4,8 +4,4 @@ Public Class frmAbout
         lblTitle.Text = My.Application.Info.Title
         lblVersion.Text = "Version " & My.Application.Info.Version.ToString
     End Sub
-
-    Private Sub btnClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClose.Click
-        Me.Close()
-    End Sub
 End Class

@@ -4,8 +4,4 @@ Public Class frmReadme
     Private Sub frmReadme_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         txtReadme.Text = File.ReadAllText(Path.Combine(My.Application.Info.DirectoryPath, "Readme.txt"))
     End Sub
-
-    Private Sub btnClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnClose.Click
-        Me.Close()
-    End Sub
 End Class

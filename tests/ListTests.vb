@@ -9,15 +9,6 @@ Public Class ListTests
         Reset()
     End Sub
 
-    Private Function Row(ByVal i As Integer) As String
-        Return String.Join("|", f.lvList.Items(i).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text))
-    End Function
-
-    Private Sub SelectRow(ByVal i As Integer)
-        f.lvList.Items(i).Selected = True
-        Pump(50)
-    End Sub
-
     <Test>
     Public Sub AddPortRedirectionAndSocksTunnels()
         Fill("rdp", "host1", "bob", "secret", "10.1.2.3", "3390", "3389")

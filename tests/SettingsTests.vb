@@ -26,8 +26,9 @@ Public Class SettingsTests
         f.SaveSettingsToEncryptedFileToolStripMenuItem.PerformClick()
     End Sub
 
-    Private Function Row(ByVal i As Integer) As String
-        Return String.Join("|", f.lvList.Items(i).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text)) & "|" & f.lvList.Items(i).SubItems(2).Tag
+    ' A row's texts, then the password it keeps
+    Private Function RowAndPassword(ByVal i As Integer) As String
+        Return Row(i) & "|" & f.lvList.Items(i).SubItems(2).Tag
     End Function
 
     ' A dialog's button, clicked once the dialog's own loop runs
@@ -51,7 +52,7 @@ Public Class SettingsTests
         Assert.That(Messages(0), Does.StartWith("You have not set the master password"))
         Assert.That(File.Exists(Path.Combine(dir, "settings.enc")))
         f = Start()
-        Assert.That(Row(0), [Is].EqualTo("proxy|127.0.0.1|tunnel|No|SOCKS over Proxy on 1080|tunnel"))
+        Assert.That(RowAndPassword(0), [Is].EqualTo("proxy|127.0.0.1|tunnel|No|SOCKS over Proxy on 1080|tunnel"))
         Assert.That(f.cbReconnectOnLost.Checked And Not f.cbPopupSuccess.Checked And f.cbPopupFailure.Checked)
         Assert.That(f.SaveSettingsToEncryptedFileToolStripMenuItem.Enabled)
     End Sub
@@ -77,7 +78,7 @@ Public Class SettingsTests
         EnterMasterPassword("pw")
         f = Start()
         Assert.That(Pending(), [Is].EqualTo(0), "the password was not asked")
-        Assert.That(Row(0), [Is].EqualTo("secret|127.0.0.1|tunnel|No|SOCKS over Proxy on 1080|tunnel"))
+        Assert.That(RowAndPassword(0), [Is].EqualTo("secret|127.0.0.1|tunnel|No|SOCKS over Proxy on 1080|tunnel"))
 
         EnterMasterPassword(Nothing)
         f = Start()
@@ -104,8 +105,8 @@ Public Class SettingsTests
         Assert.That(File.Exists("settings.dat"), [Is].False)
         EnterMasterPassword("pw")
         f = Start()
-        Assert.That(Row(0), [Is].EqualTo("rdp|host1|bob|No|3390:10.0.0.9:3389|bobpw"))
-        Assert.That(Row(1), [Is].EqualTo("proxy|host2|amy|No|SOCKS over Proxy on 8080|amypw"))
+        Assert.That(RowAndPassword(0), [Is].EqualTo("rdp|host1|bob|No|3390:10.0.0.9:3389|bobpw"))
+        Assert.That(RowAndPassword(1), [Is].EqualTo("proxy|host2|amy|No|SOCKS over Proxy on 8080|amypw"))
         Assert.That(f.lvList.Items(1).SubItems(4).Tag, [Is].EqualTo("443"))
     End Sub
 

@@ -42,11 +42,6 @@ Public Class TunnelTests
         Return port
     End Function
 
-    Private Sub SelectRow(ByVal i As Integer)
-        f.lvList.Items(i).Selected = True
-        Pump(50)
-    End Sub
-
     Private Function Pid(ByVal i As Integer) As Integer
         Return CInt(f.lvList.Items(i).SubItems(3).Tag)
     End Function

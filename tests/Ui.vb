@@ -80,6 +80,16 @@ Module Ui
         Pump(50)
     End Sub
 
+    ' A row of the main window's list: its texts, joined with |
+    Public Function Row(ByVal i As Integer) As String
+        Return String.Join("|", Global.EasyTunnel.My.MyProject.Forms.frmMain.lvList.Items(i).SubItems.Cast(Of ListViewItem.ListViewSubItem).Select(Function(s) s.Text))
+    End Function
+
+    Public Sub SelectRow(ByVal i As Integer)
+        Global.EasyTunnel.My.MyProject.Forms.frmMain.lvList.Items(i).Selected = True
+        Pump(50)
+    End Sub
+
     ' Answers the message boxes that come next, in this order; their texts go to Messages
     Public Sub Answer(ParamArray results() As DialogResult)
         For Each r As DialogResult In results
