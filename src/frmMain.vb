@@ -18,6 +18,7 @@ Public Class frmMain
     Private AllConnected As Boolean = False 'Some tunnels may already be connected
     Private closedViaControlBox As Boolean = False  'Will determine behaviour if closed 
     'upon shutdown/logoff better debugging
+    Private IsRestoring As Boolean = False  'Coming back from the tray: Resize must not hide the form again
 #End Region
 
 #Region "Events (Form, runtime)"
@@ -372,7 +373,7 @@ Public Class frmMain
 #Region "Minimize to tray"
     Private Sub frmMain_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         If cbMinimize.Checked Then
-            If Me.WindowState = FormWindowState.Minimized Then
+            If Me.WindowState = FormWindowState.Minimized And Not IsRestoring Then
                 niNotify.Visible = True
                 Me.Visible = False
             End If
@@ -381,8 +382,10 @@ Public Class frmMain
 
     Private Sub niNotify_BalloonTipClicked(ByVal sender As Object, ByVal e As System.EventArgs) Handles niNotify.BalloonTipClicked
         With Me
+            IsRestoring = True
             .Visible = True
             If Me.WindowState = FormWindowState.Minimized Then Me.WindowState = FormWindowState.Normal
+            IsRestoring = False
             Me.ShowInTaskbar = True
             niNotify.Visible = False
         End With
@@ -734,8 +737,10 @@ Public Class frmMain
     Private Sub niNotify_Mouseup(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles niNotify.MouseUp
         If e.Button = Windows.Forms.MouseButtons.Left Then
             With Me
+                IsRestoring = True
                 .Visible = True
                 If Me.WindowState = FormWindowState.Minimized Then Me.WindowState = FormWindowState.Normal
+                IsRestoring = False
                 Me.ShowInTaskbar = True
                 niNotify.Visible = False
             End With
@@ -1034,8 +1039,10 @@ Public Class frmMain
     Private Sub ToolStripMenuItem2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ToolStripMenuItem2.Click
         'Open program via tray menu
         With Me
+            IsRestoring = True
             .Visible = True
             If Me.WindowState = FormWindowState.Minimized Then .WindowState = FormWindowState.Normal
+            IsRestoring = False
             niNotify.Visible = False
         End With
     End Sub

@@ -134,7 +134,8 @@ Public Class SettingsTests
             Xdo("windowminimize " & id)
             Assert.That(WaitFor(Function() f.niNotify.Visible And Not Shown(), 5), "not in the tray")
             way.Value.Invoke()
-            Assert.That(WaitFor(Function() Shown() And Not f.niNotify.Visible, 5), way.Key)
+            Assert.That(WaitFor(Function() Shown() And Not f.niNotify.Visible And f.WindowState = FormWindowState.Normal, 5), way.Key)
+            Assert.That(f.Visible And f.msMenu.Visible, way.Key & ": the form or its menu bar is hidden")
         Next
         blnSettingsChanged = False
         Answer(DialogResult.No)
