@@ -1004,6 +1004,7 @@ Public Class frmMain
         txtHost.Text = ""
         txtUser.Text = ""
         txtPass.Text = ""
+        strConnectPassword = ""
         cbRedirection.Checked = False
     End Sub
 #End Region

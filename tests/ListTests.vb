@@ -13,14 +13,17 @@ Public Class ListTests
     Public Sub AddPortRedirectionAndSocksTunnels()
         Fill("rdp", "host1", "bob", "secret", "10.1.2.3", "3390", "3389")
         f.btnAdd.PerformClick()
+        f.txtConnectionName.Text = "web" : f.txtHost.Text = "host3" : f.txtUser.Text = "cy"
+        f.btnAdd.PerformClick() ' the password field never entered
         Fill("proxy", "host2", "amy", "", "", "8080")
         f.txtPass.Focus()
         f.txtPass.Text = "other"
         f.btnAdd.PerformClick() ' as Enter does, the focus still in the password field
         Assert.That(Row(0), [Is].EqualTo("rdp|host1|bob|No|3390:10.1.2.3:3389"))
-        Assert.That(Row(1), [Is].EqualTo("proxy|host2|amy|No|SOCKS over Proxy on 8080"))
+        Assert.That(Row(2), [Is].EqualTo("proxy|host2|amy|No|SOCKS over Proxy on 8080"))
         Assert.That(f.lvList.Items(0).SubItems(2).Tag, [Is].EqualTo("secret"))
-        Assert.That(f.lvList.Items(1).SubItems(2).Tag, [Is].EqualTo("other"))
+        Assert.That(f.lvList.Items(1).SubItems(2).Tag, [Is].Empty, "the last tunnel's password was taken")
+        Assert.That(f.lvList.Items(2).SubItems(2).Tag, [Is].EqualTo("other"))
         Assert.That(f.txtConnectionName.Text, [Is].Empty, "fields not cleared")
     End Sub
 
