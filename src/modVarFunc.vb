@@ -181,6 +181,7 @@ Module modVarFunc
 
         ' convert encrypt key to byte array
         bytEncryptionKeyBytes = System.Text.Encoding.UTF8.GetBytes(vstrEncryptionKey.ToCharArray)
+        ReDim Preserve bytEncryptionKeyBytes(31)
 
         ' open connection for cryptographic service provider
         objRijndaelManaged = New RijndaelManaged
@@ -248,6 +249,7 @@ Module modVarFunc
 
         ' convert secret key to byte array
         bytDecryptionKeyBytes = System.Text.Encoding.UTF8.GetBytes(vstrDecryptionKey.ToCharArray)
+        ReDim Preserve bytDecryptionKeyBytes(31)
 
         ' create the byte array to temporarily hold decrypted characters
         ReDim bytTextBytes(bytEncryptedBytes.Length)

@@ -61,13 +61,13 @@ Public Class SettingsTests
     Public Sub MasterPasswordIsAskedAtTheNextStart()
         AddSocks("secret", "127.0.0.1", "1080")
         Expect("frmSetPassword", Sub(d)
-                                     CType(d, frmSetPassword).txtPassword.Text = "pw"
+                                     CType(d, frmSetPassword).txtPassword.Text = "mot de passe é"
                                      CType(d, frmSetPassword).txtConfirm.Text = "px"
                                      Click(CType(d, frmSetPassword).btnOK)
                                  End Sub)
         Answer(DialogResult.OK)
         Expect("frmSetPassword", Sub(d)
-                                     CType(d, frmSetPassword).txtConfirm.Text = "pw"
+                                     CType(d, frmSetPassword).txtConfirm.Text = "mot de passe é"
                                      Click(CType(d, frmSetPassword).btnOK)
                                  End Sub)
         Answer(DialogResult.OK)
@@ -75,7 +75,7 @@ Public Class SettingsTests
         Assert.That(Messages(0), Does.Contain("do not match"))
         Assert.That(Messages(1), Does.StartWith("All saved to settings.enc"))
 
-        EnterMasterPassword("pw")
+        EnterMasterPassword("mot de passe é")
         f = Start()
         Assert.That(Pending(), [Is].EqualTo(0), "the password was not asked")
         Assert.That(RowAndPassword(0), [Is].EqualTo("secret|127.0.0.1|tunnel|No|SOCKS over Proxy on 1080|tunnel"))
