@@ -323,17 +323,17 @@ Public Class frmMain
                     lvList.Items.Item(n).BackColor = Color.LightSalmon
                     lvList.Items.Item(n).SubItems(3).Tag = "0"
                     lvList.Items.Item(n).SubItems(3).Text = "No"
-                    If cbPopupFailure.Checked Then
+                    If cbPopupFailure.Checked Or cbReconnectOnLost.Checked Then
                         If cbReconnectOnLost.Checked Then
                             If intAt <= intMax Then intAt = intAt + 1
                             If intAt > intMax Then
                                 If Me.WindowState = FormWindowState.Minimized And cbMinimize.Checked Then
                                     niNotify.BalloonTipText = "Connection lost for : <" & lvList.Items(n).SubItems(0).Text & ">. Not attempting any more reconnects..."
                                     niNotify.BalloonTipTitle = "EasyTunnel"
-                                    niNotify.ShowBalloonTip(5000)
+                                    If cbPopupFailure.Checked Then niNotify.ShowBalloonTip(5000)
                                     lvList.Items(n).Selected = True
                                 Else
-                                    MessageBox.Show("Connection lost for : <" & lvList.Items(n).SubItems(0).Text & ">" & vbNewLine _
+                                    If cbPopupFailure.Checked Then MessageBox.Show("Connection lost for : <" & lvList.Items(n).SubItems(0).Text & ">" & vbNewLine _
                                     & "Not attempting any more reconnects...", "EasyTunnel", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                                     lvList.Items(n).Selected = True
                                 End If
@@ -342,11 +342,11 @@ Public Class frmMain
                             If Me.WindowState = FormWindowState.Minimized And cbMinimize.Checked Then
                                 niNotify.BalloonTipText = "Connection lost for : <" & lvList.Items(n).SubItems(0).Text & "> - Reconnected on try " & intAt & " of " & intMax & "..."
                                 niNotify.BalloonTipTitle = "EasyTunnel"
-                                niNotify.ShowBalloonTip(5000)
+                                If cbPopupFailure.Checked Then niNotify.ShowBalloonTip(5000)
                                 lvList.Items(n).Selected = True
                                 ConnectTunnel(False)
                             Else
-                                MessageBox.Show("Connection lost for : " & lvList.Items(n).SubItems(0).Text & vbNewLine _
+                                If cbPopupFailure.Checked Then MessageBox.Show("Connection lost for : " & lvList.Items(n).SubItems(0).Text & vbNewLine _
                                 & "Attempting reconnect " & intAt & " of " & intMax & "...", "EasyTunnel", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
                                 lvList.Items(n).Selected = True
                                 ConnectTunnel(False)

@@ -184,6 +184,19 @@ Public Class TunnelTests
     End Sub
 
     <Test>
+    Public Sub KeepAliveWithoutPopupsReconnectsSilently()
+        f.cbPopupFailure.Checked = False
+        f.cbReconnectOnLost.Checked = True
+        AddTunnel("kept")
+        SelectRow(0)
+        f.tsmiConnect.PerformClick()
+        Dim first As Integer = Pid(0)
+        Process.GetProcessById(first).Kill()
+        Assert.That(WaitFor(Function() Pid(0) <> first And Alive(Pid(0)), 10), "no reconnect")
+        Assert.That(Messages, [Is].Empty)
+    End Sub
+
+    <Test>
     Public Sub KeepAliveGivesUpAfterThreeTries()
         f.cbReconnectOnLost.Checked = True
         AddTunnel("refused", pass:="wrong password")
