@@ -713,6 +713,7 @@ Public Class frmMain
 
     Private Sub ConnectAllTunnelsToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ConnectAllTunnelsToolStripMenuItem.Click
         Dim x As Integer
+        intAt = 0
         For x = 0 To (lvList.Items.Count - 1)
             lvList.Items(x).Selected = True
             If lvList.Items(x).SubItems(3).Text = "No" Then
@@ -750,6 +751,7 @@ Public Class frmMain
 
     Private Sub tsmiConnectAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsmiConnectAll.Click
         Dim x As Integer
+        intAt = 0
         For x = 0 To (lvList.Items.Count - 1)
             lvList.Items(x).Selected = True
             If lvList.Items(x).SubItems(3).Text = "No" Then

@@ -208,6 +208,12 @@ Public Class TunnelTests
         Assert.That(Messages(3), Does.Contain("Not attempting any more reconnects"))
         Pump(3000)
         Assert.That(f.lvList.Items(0).SubItems(3).Text, [Is].EqualTo("No"))
+        AddTunnel("second")
+        Answer(DialogResult.OK)
+        f.tsmiConnectAll.PerformClick()
+        Assert.That(WaitFor(Function() Pending() = 0, 20), "no message after Connect all")
+        f.cbReconnectOnLost.Checked = False : f.cbPopupFailure.Checked = False
+        Assert.That(Messages(4), Does.Contain("Attempting reconnect 1 of 3"), "Connect all did not start the tries anew")
     End Sub
 
     <Test>
