@@ -260,8 +260,8 @@ Public Class frmMain
                     latestReader = Nothing
                     wClient.Dispose()
                     wClient = Nothing
-                    LatestVerMajor = CInt(Mid(latestVerString, 1, 1))
-                    LatestVerMinor = CInt(Mid(latestVerString, 3, 1))
+                    LatestVerMajor = CInt(Split(latestVerString, ".")(0))
+                    LatestVerMinor = CInt(Split(latestVerString, ".")(1))
                     strIMajor = My.Application.Info.Version.Major
                     strIMinor = My.Application.Info.Version.Minor
                     If LatestVerMajor > strIMajor Then
@@ -276,6 +276,7 @@ Public Class frmMain
                 End If
             End If
         Catch
+            If Show = True Then MessageBox.Show("Error : " & Err.Description, "EasyTunnel", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
         End Try
 
     End Sub
