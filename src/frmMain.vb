@@ -83,7 +83,7 @@ Public Class frmMain
         If e.Cancel = True Then
         Else
             Dim ans As DialogResult
-            If lvList.SelectedItems.Count > 0 Then
+            If lvList.Items.Cast(Of ListViewItem).Any(Function(i) i.SubItems(3).Text = "Yes") Then
                 ans = MessageBox.Show("Are you sure you want to exit ? (The connected tunnel(s) will be disconnected.)", "EasyTunnel - Confirm close", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
             Else
                 ans = MessageBox.Show("Are you sure you want to exit ?", "EasyTunnel - Confirm close", MessageBoxButtons.YesNo, MessageBoxIcon.Exclamation)
