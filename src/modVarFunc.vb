@@ -288,7 +288,7 @@ Module modVarFunc
         strStringWithOutNulls = vstrStringWithNulls
 
         Do While intPosition > 0
-            intPosition = InStr(intPosition, vstrStringWithNulls, vbNullChar)
+            intPosition = InStr(intPosition, strStringWithOutNulls, vbNullChar)
 
             If intPosition > 0 Then
                 strStringWithOutNulls = Left$(strStringWithOutNulls, intPosition - 1) & _
