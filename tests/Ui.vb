@@ -23,7 +23,7 @@ Module Ui
     Public Function Start() As frmMain
         EndTunnels()
         Global.EasyTunnel.My.MyProject.Forms.frmMain = Nothing
-        modVarFunc.answer = "" : passToLoad = "" : strConnectPassword = ""
+        modVarFunc.answer = "" : passToLoad = ""
         mblnPermissionToSave = False : blnSettingsChanged = False
         Global.EasyTunnel.My.MyProject.Forms.frmMain.Show()
         Pump(300)
@@ -44,7 +44,6 @@ Module Ui
         EndTunnels()
         steps.Clear()
         Messages.Clear()
-        strConnectPassword = ""
     End Sub
 
     Private Sub EndTunnels()
