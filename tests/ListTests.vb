@@ -1,4 +1,4 @@
-' Jobs 2 to 7: the tunnel list and its fields, through the main window's own controls.
+' The tunnel list and its fields, through the main window's own controls.
 <TestFixture, Apartment(Threading.ApartmentState.STA)>
 Public Class ListTests
     Private f As frmMain

@@ -1,6 +1,6 @@
 Imports System.IO
 
-' Jobs 12 to 18: the settings file, the master password, settings.dat, options, tray and closing.
+' The settings file, the master password, settings.dat, options, tray and closing.
 <TestFixture, Apartment(Threading.ApartmentState.STA)>
 Public Class SettingsTests
     Private f As frmMain

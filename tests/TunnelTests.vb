@@ -1,7 +1,7 @@
 Imports System.Net
 Imports System.Net.Sockets
 
-' Jobs 8 to 11: tunnels through plink.exe and the stand-in SSH server (127.0.0.1:2222).
+' Tunnels through plink.exe and the stand-in SSH server (127.0.0.1:2222).
 <TestFixture, Apartment(Threading.ApartmentState.STA)>
 Public Class TunnelTests
     Private f As frmMain

@@ -1,6 +1,6 @@
 Imports System.IO
 
-' Jobs 19 and 20: the stand-in web site
+' Check for updates and the site link, with the stand-in web site
 ' (stubs/update-site.sh) and the stand-in browser (stubs/xdg-open, on PATH).
 <TestFixture, Apartment(Threading.ApartmentState.STA)>
 Public Class UpdateTests
