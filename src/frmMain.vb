@@ -845,12 +845,12 @@ Public Class frmMain
         frmReadme.ShowDialog()
     End Sub
 
-    Private Sub ToolStripMenuItem5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsmiConnect.Click
+    Private Sub tsmiConnect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsmiConnect.Click
         intAt = 0
         ConnectTunnel(False)
     End Sub
 
-    Private Sub ToolStripMenuItem6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsmiDisconnect.Click
+    Private Sub tsmiDisconnect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tsmiDisconnect.Click
         intAt = 0
         DisconnectTunnel()
     End Sub
