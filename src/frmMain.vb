@@ -247,8 +247,8 @@ Public Class frmMain
         Try
             Dim Url As String = "http://www.quanoro.example/latestversion/easytunnel.txt"
             Dim wClient As New WebClient
-            Dim strIMajor As Integer
-            Dim strIMinor As Integer
+            Dim CurrentVerMajor As Integer
+            Dim CurrentVerMinor As Integer
             Dim LatestVerMajor As Integer
             Dim LatestVerMinor As Integer
             If My.Computer.Network.IsAvailable Then
@@ -262,15 +262,15 @@ Public Class frmMain
                     wClient = Nothing
                     LatestVerMajor = CInt(Split(latestVerString, ".")(0))
                     LatestVerMinor = CInt(Split(latestVerString, ".")(1))
-                    strIMajor = My.Application.Info.Version.Major
-                    strIMinor = My.Application.Info.Version.Minor
-                    If LatestVerMajor > strIMajor Then
+                    CurrentVerMajor = My.Application.Info.Version.Major
+                    CurrentVerMinor = My.Application.Info.Version.Minor
+                    If LatestVerMajor > CurrentVerMajor Then
                         If MessageBox.Show("A new version of EasyTunnel is available (" & LatestVerMajor & "." & LatestVerMinor & "). Do you want to go to the download page ?", "New version available", MessageBoxButtons.YesNo, MessageBoxIcon.Information) = Windows.Forms.DialogResult.Yes Then Process.Start("xdg-open", "http://www.quanoro.example/downloads/")
-                    ElseIf LatestVerMinor > strIMinor And LatestVerMajor = strIMajor Then
+                    ElseIf LatestVerMinor > CurrentVerMinor And LatestVerMajor = CurrentVerMajor Then
                         If MessageBox.Show("A new version of EasyTunnel is available (" & LatestVerMajor & "." & LatestVerMinor & "). Do you want to go to the download page ?", "New version available", MessageBoxButtons.YesNo, MessageBoxIcon.Information) = Windows.Forms.DialogResult.Yes Then Process.Start("xdg-open", "http://www.quanoro.example/downloads/")
                     Else
                         If Show = True Then
-                            If MessageBox.Show("You are currently running the latest version of EasyTunnel (" & strIMajor & "." & strIMinor & ")." & vbNewLine & "Would you still like to visit the Website to check for news ?", "EasyTunnel", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then Process.Start("xdg-open", "http://www.quanoro.example/")
+                            If MessageBox.Show("You are currently running the latest version of EasyTunnel (" & CurrentVerMajor & "." & CurrentVerMinor & ")." & vbNewLine & "Would you still like to visit the Website to check for news ?", "EasyTunnel", MessageBoxButtons.YesNo, MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then Process.Start("xdg-open", "http://www.quanoro.example/")
                         End If
                     End If
                 End If

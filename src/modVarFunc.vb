@@ -91,7 +91,7 @@ Module modVarFunc
         Dim strReadTextStream As New System.IO.StreamReader(fsSettingsFile)
 
         Try
-            Dim intThisTunnel As Integer
+            Dim intTunnelCount As Integer
             Dim intTunnelList As Integer
 
             Dim strVersion As String = DecryptString128Bit(strReadTextStream.ReadLine(), strPassword)
@@ -111,10 +111,10 @@ Module modVarFunc
             EasyTunnel.frmMain.txtToPort.Text = DecryptString128Bit(strReadTextStream.ReadLine(), strPassword)
             EasyTunnel.frmMain.cbRedirection.Checked = DecryptString128Bit(strReadTextStream.ReadLine(), strPassword)
 
-            intThisTunnel = DecryptString128Bit(strReadTextStream.ReadLine(), strPassword)
+            intTunnelCount = DecryptString128Bit(strReadTextStream.ReadLine(), strPassword)
 
-            If intThisTunnel > 0 Then
-                For intTunnelList = 0 To intThisTunnel - 1
+            If intTunnelCount > 0 Then
+                For intTunnelList = 0 To intTunnelCount - 1
                    EasyTunnel.frmMain.lvList.Items.Add(DecryptString128Bit(strReadTextStream.ReadLine(), strPassword))
 
                    EasyTunnel.frmMain.lvList.Items.Item(intTunnelList).SubItems.Add(DecryptString128Bit(strReadTextStream.ReadLine(), strPassword))
