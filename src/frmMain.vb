@@ -7,7 +7,6 @@ Public Class frmMain
 #Region "Designer and Form Declarations and properties"
     Private IsEditMode As Boolean = False
     Private prcProcess As New Process
-    Private pid As Integer = 0
     Private respond As Boolean = False
     Private clrFieldBackColor As System.Drawing.Color
     Private clrButtonBackColor As System.Drawing.Color
@@ -600,10 +599,8 @@ Public Class frmMain
                 prcIn.Close()
                 prcOut.Close()
                 prcErr.Close()
-                pid = prcProcess.Id
-                lvList.SelectedItems(0).SubItems(3).Tag = pid
+                lvList.SelectedItems(0).SubItems(3).Tag = prcProcess.Id
                 lvList.SelectedItems(0).SubItems(3).Text = "Yes"
-                pid = 0
             Catch
                 MessageBox.Show("Error : " & Err.Description, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End Try
@@ -630,10 +627,8 @@ Public Class frmMain
                 prcIn.Close()
                 prcOut.Close()
                 prcErr.Close()
-                pid = prcProcess.Id
-                lvList.SelectedItems(0).SubItems(3).Tag = pid
+                lvList.SelectedItems(0).SubItems(3).Tag = prcProcess.Id
                 lvList.SelectedItems(0).SubItems(3).Text = "Yes"
-                pid = 0
             Catch
                 MessageBox.Show("Error : " & Err.Description, "Error", MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
             End Try
