@@ -460,7 +460,7 @@ Public Class frmMain
 
     Private Sub lvList_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles lvList.KeyPress
         If lvList.SelectedItems.Count > 0 Then
-            If Asc(e.KeyChar) = 32 Then
+            If Asc(e.KeyChar) = Keys.Space Then
                 If lvList.SelectedItems(0).SubItems(3).Text = "No" Then
                     tsmiConnect.PerformClick()
                 Else
@@ -776,7 +776,7 @@ Public Class frmMain
         If CStr(e.KeyChar) >= "0" And CStr(e.KeyChar) <= "9" Then
             e.Handled = False
         Else
-            If Asc(e.KeyChar) = 8 Then
+            If Asc(e.KeyChar) = Keys.Back Then
                 e.Handled = False
             Else
                 e.Handled = True
@@ -799,7 +799,7 @@ Public Class frmMain
         If CStr(e.KeyChar) >= "0" And CStr(e.KeyChar) <= "9" Or CStr(e.KeyChar) = "." Then
             e.Handled = False
         Else
-            If Asc(e.KeyChar) = 8 Then
+            If Asc(e.KeyChar) = Keys.Back Then
                 e.Handled = False
             Else
                 If CStr(e.KeyChar) = "," Then
@@ -820,7 +820,7 @@ Public Class frmMain
         If CStr(e.KeyChar) >= "0" And CStr(e.KeyChar) <= "9" Then
             e.Handled = False
         Else
-            If Asc(e.KeyChar) = 8 Then e.Handled = False Else e.Handled = True
+            If Asc(e.KeyChar) = Keys.Back Then e.Handled = False Else e.Handled = True
         End If
     End Sub
 
@@ -832,7 +832,7 @@ Public Class frmMain
         If CStr(e.KeyChar) >= "0" And CStr(e.KeyChar) <= "9" Then
             e.Handled = False
         Else
-            If Asc(e.KeyChar) = 8 Then e.Handled = False Else e.Handled = True
+            If Asc(e.KeyChar) = Keys.Back Then e.Handled = False Else e.Handled = True
         End If
     End Sub
 
@@ -859,7 +859,7 @@ Public Class frmMain
     End Sub
 
     Private Sub txtSOCKSPort_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles txtSOCKSPort.KeyPress
-        If CStr(e.KeyChar) >= "0" And CStr(e.KeyChar) <= "9" Then e.Handled = False Else If Asc(e.KeyChar) = 8 Then e.Handled = False Else e.Handled = True
+        If CStr(e.KeyChar) >= "0" And CStr(e.KeyChar) <= "9" Then e.Handled = False Else If Asc(e.KeyChar) = Keys.Back Then e.Handled = False Else e.Handled = True
     End Sub
 
     Private Sub txtSOCKSPort_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtSOCKSPort.TextChanged
