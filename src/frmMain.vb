@@ -36,7 +36,7 @@ Public Class frmMain
         Dim t As Integer
         Dim a As Integer
 
-        'ADDED //COMMIT// as fix for shutdown-generated hang
+        'Fix for shutdown-generated hang
         If closedViaControlBox = False Then
             If cbMinimize.Checked And Me.WindowState = FormWindowState.Minimized Then
                 niNotify.BalloonTipText = "Computer is shutting down, closing all tunnels and EasyTunnel !"
